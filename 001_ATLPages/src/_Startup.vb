@@ -84,9 +84,8 @@ Public Class _Startup
 
         Dim objects As Object = m_pSite.GetEventSourceInstance("EnvironmentEvents", "DebuggerEvents")
         If Not objects Is Nothing Then
-            ' The raw COM object is wrapped in the typed EnvDTE interface so the WithEvents field
-            ' can bind handlers to it.
-            EnvironmentEvents.DebuggerEvents = CType(Runtime.InteropServices.Marshal.CreateWrapperOfType(objects, GetType(EnvDTE.DebuggerEvents)), EnvDTE.DebuggerEvents)
+            ' The source is cast to its EnvDTE type so the WithEvents field can bind handlers to it.
+            EnvironmentEvents.DebuggerEvents = CType(objects, EnvDTE.DebuggerEvents)
             objects = Nothing
         End If
 
@@ -94,67 +93,67 @@ Public Class _Startup
         If Not objects Is Nothing Then
             ' Misc files and solution items share the ProjectItemsEvents type but come from
             ' separate named sources.
-            EnvironmentEvents.MiscFilesEvents = CType(Runtime.InteropServices.Marshal.CreateWrapperOfType(objects, GetType(EnvDTE.ProjectItemsEvents)), EnvDTE.ProjectItemsEvents)
+            EnvironmentEvents.MiscFilesEvents = CType(objects, EnvDTE.ProjectItemsEvents)
             objects = Nothing
         End If
 
         objects = m_pSite.GetEventSourceInstance("EnvironmentEvents", "SolutionItemsEvents")
         If Not objects Is Nothing Then
-            EnvironmentEvents.SolutionItemsEvents = CType(Runtime.InteropServices.Marshal.CreateWrapperOfType(objects, GetType(EnvDTE.ProjectItemsEvents)), EnvDTE.ProjectItemsEvents)
+            EnvironmentEvents.SolutionItemsEvents = CType(objects, EnvDTE.ProjectItemsEvents)
             objects = Nothing
         End If
 
         objects = m_pSite.GetEventSourceInstance("EnvironmentEvents", "SolutionEvents")
         If Not objects Is Nothing Then
-            EnvironmentEvents.SolutionEvents = CType(Runtime.InteropServices.Marshal.CreateWrapperOfType(objects, GetType(EnvDTE.SolutionEvents)), EnvDTE.SolutionEvents)
+            EnvironmentEvents.SolutionEvents = CType(objects, EnvDTE.SolutionEvents)
             objects = Nothing
         End If
 
         objects = m_pSite.GetEventSourceInstance("EnvironmentEvents", "BuildEvents")
         If Not objects Is Nothing Then
-            EnvironmentEvents.BuildEvents = CType(Runtime.InteropServices.Marshal.CreateWrapperOfType(objects, GetType(EnvDTE.BuildEvents)), EnvDTE.BuildEvents)
+            EnvironmentEvents.BuildEvents = CType(objects, EnvDTE.BuildEvents)
             objects = Nothing
         End If
 
         objects = m_pSite.GetEventSourceInstance("EnvironmentEvents", "SelectionEvents")
         If Not objects Is Nothing Then
-            EnvironmentEvents.SelectionEvents = CType(Runtime.InteropServices.Marshal.CreateWrapperOfType(objects, GetType(EnvDTE.SelectionEvents)), EnvDTE.SelectionEvents)
+            EnvironmentEvents.SelectionEvents = CType(objects, EnvDTE.SelectionEvents)
             objects = Nothing
         End If
 
         objects = m_pSite.GetEventSourceInstance("EnvironmentEvents", "OutputWindowEvents")
         If Not objects Is Nothing Then
-            EnvironmentEvents.OutputWindowEvents = CType(Runtime.InteropServices.Marshal.CreateWrapperOfType(objects, GetType(EnvDTE.OutputWindowEvents)), EnvDTE.OutputWindowEvents)
+            EnvironmentEvents.OutputWindowEvents = CType(objects, EnvDTE.OutputWindowEvents)
             objects = Nothing
         End If
 
         objects = m_pSite.GetEventSourceInstance("EnvironmentEvents", "FindEvents")
         If Not objects Is Nothing Then
-            EnvironmentEvents.FindEvents = CType(Runtime.InteropServices.Marshal.CreateWrapperOfType(objects, GetType(EnvDTE.FindEvents)), EnvDTE.FindEvents)
+            EnvironmentEvents.FindEvents = CType(objects, EnvDTE.FindEvents)
             objects = Nothing
         End If
 
         objects = m_pSite.GetEventSourceInstance("EnvironmentEvents", "TaskListEvents")
         If Not objects Is Nothing Then
-            EnvironmentEvents.TaskListEvents = CType(Runtime.InteropServices.Marshal.CreateWrapperOfType(objects, GetType(EnvDTE.TaskListEvents)), EnvDTE.TaskListEvents)
+            EnvironmentEvents.TaskListEvents = CType(objects, EnvDTE.TaskListEvents)
             objects = Nothing
         End If
 
         objects = m_pSite.GetEventSourceInstance("EnvironmentEvents", "WindowEvents")
         If Not objects Is Nothing Then
-            EnvironmentEvents.WindowEvents = CType(Runtime.InteropServices.Marshal.CreateWrapperOfType(objects, GetType(EnvDTE.WindowEvents)), EnvDTE.WindowEvents)
+            EnvironmentEvents.WindowEvents = CType(objects, EnvDTE.WindowEvents)
             objects = Nothing
         End If
 
         objects = m_pSite.GetEventSourceInstance("EnvironmentEvents", "DocumentEvents")
         If Not objects Is Nothing Then
-            EnvironmentEvents.DocumentEvents = CType(Runtime.InteropServices.Marshal.CreateWrapperOfType(objects, GetType(EnvDTE.DocumentEvents)), EnvDTE.DocumentEvents)
+            EnvironmentEvents.DocumentEvents = CType(objects, EnvDTE.DocumentEvents)
             objects = Nothing
         End If
 
         objects = m_pSite.GetEventSourceInstance("EnvironmentEvents", "DTEEvents")
         If Not objects Is Nothing Then
-            EnvironmentEvents.DTEEvents = CType(Runtime.InteropServices.Marshal.CreateWrapperOfType(objects, GetType(EnvDTE.DTEEvents)), EnvDTE.DTEEvents)
+            EnvironmentEvents.DTEEvents = CType(objects, EnvDTE.DTEEvents)
             objects = Nothing
         End If
 

@@ -27,7 +27,7 @@ Public Module InterfaceDocGenerator
     ''' </summary>
     Sub InterfaceDocGenerator()
 
-        Dim oCodeModel As CodeModel
+        Dim oCodeModel As VCCodeModel
         Dim oCodeINTF As Microsoft.VisualStudio.VCCodeModel.VCCodeInterface
         Dim oCodeCLS As Microsoft.VisualStudio.VCCodeModel.VCCodeClass
         Dim oCodeMethod As Microsoft.VisualStudio.VCCodeModel.VCCodeFunction
@@ -161,7 +161,7 @@ Public Module InterfaceDocGenerator
 
         intStartChar = 1
         intLenComment = Len(strComment)
-        For intEOLChar = intStartChar To intLenComment - 1
+        For intEOLChar = intStartChar To intLenComment
 
             intStartChar = intEOLChar
             intEOLChar = InStr(intEOLChar, strComment, strEOL)
