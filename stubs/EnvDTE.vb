@@ -116,32 +116,17 @@ Namespace Global.EnvDTE
 
     Public Class CodeClass
         Inherits CodeElement
-
-        Public ReadOnly Property Members As CodeElements
-            Get
-                Return Children
-            End Get
-        End Property
+        Public ReadOnly Property Members As CodeElements = Children
     End Class
 
     Public Class CodeStruct
         Inherits CodeElement
-
-        Public ReadOnly Property Members As CodeElements
-            Get
-                Return Children
-            End Get
-        End Property
+        Public ReadOnly Property Members As CodeElements = Children
     End Class
 
     Public Class CodeNamespace
         Inherits CodeElement
-
-        Public ReadOnly Property Members As CodeElements
-            Get
-                Return Children
-            End Get
-        End Property
+        Public ReadOnly Property Members As CodeElements = Children
     End Class
 
     Public Enum vsCMInfoLocation

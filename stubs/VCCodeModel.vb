@@ -66,12 +66,7 @@ Namespace Global.Microsoft.VisualStudio.VCCodeModel
         Public Property IsVirtual As Boolean
         Public Property IsInjected As Boolean
         Public Property InfoLocation As vsCMInfoLocation = vsCMInfoLocation.vsCMInfoLocationProject
-
-        Public ReadOnly Property Attributes As VCCodeElements
-            Get
-                Return Children
-            End Get
-        End Property
+        Public ReadOnly Property Attributes As VCCodeElements = Children
     End Class
 
     ''' <summary>
