@@ -82,79 +82,79 @@ Public Class _Startup
         ' This runs before any event field or DTE is assigned, so code here cannot rely on them.
         StartupHelper()
 
-        Dim objects As Object = m_pSite.GetEventSourceInstance("EnvironmentEvents", "DebuggerEvents")
-        If Not objects Is Nothing Then
+        Dim o As Object = m_pSite.GetEventSourceInstance("EnvironmentEvents", "DebuggerEvents")
+        If Not o Is Nothing Then
             ' The source is cast to its EnvDTE type so the WithEvents field can bind handlers to it.
-            EnvironmentEvents.DebuggerEvents = CType(objects, EnvDTE.DebuggerEvents)
-            objects = Nothing
+            EnvironmentEvents.DebuggerEvents = CType(o, EnvDTE.DebuggerEvents)
+            o = Nothing
         End If
 
-        objects = m_pSite.GetEventSourceInstance("EnvironmentEvents", "MiscFilesEvents")
-        If Not objects Is Nothing Then
+        o = m_pSite.GetEventSourceInstance("EnvironmentEvents", "MiscFilesEvents")
+        If Not o Is Nothing Then
             ' Misc files and solution items share the ProjectItemsEvents type but come from
             ' separate named sources.
-            EnvironmentEvents.MiscFilesEvents = CType(objects, EnvDTE.ProjectItemsEvents)
-            objects = Nothing
+            EnvironmentEvents.MiscFilesEvents = CType(o, EnvDTE.ProjectItemsEvents)
+            o = Nothing
         End If
 
-        objects = m_pSite.GetEventSourceInstance("EnvironmentEvents", "SolutionItemsEvents")
-        If Not objects Is Nothing Then
-            EnvironmentEvents.SolutionItemsEvents = CType(objects, EnvDTE.ProjectItemsEvents)
-            objects = Nothing
+        o = m_pSite.GetEventSourceInstance("EnvironmentEvents", "SolutionItemsEvents")
+        If Not o Is Nothing Then
+            EnvironmentEvents.SolutionItemsEvents = CType(o, EnvDTE.ProjectItemsEvents)
+            o = Nothing
         End If
 
-        objects = m_pSite.GetEventSourceInstance("EnvironmentEvents", "SolutionEvents")
-        If Not objects Is Nothing Then
-            EnvironmentEvents.SolutionEvents = CType(objects, EnvDTE.SolutionEvents)
-            objects = Nothing
+        o = m_pSite.GetEventSourceInstance("EnvironmentEvents", "SolutionEvents")
+        If Not o Is Nothing Then
+            EnvironmentEvents.SolutionEvents = CType(o, EnvDTE.SolutionEvents)
+            o = Nothing
         End If
 
-        objects = m_pSite.GetEventSourceInstance("EnvironmentEvents", "BuildEvents")
-        If Not objects Is Nothing Then
-            EnvironmentEvents.BuildEvents = CType(objects, EnvDTE.BuildEvents)
-            objects = Nothing
+        o = m_pSite.GetEventSourceInstance("EnvironmentEvents", "BuildEvents")
+        If Not o Is Nothing Then
+            EnvironmentEvents.BuildEvents = CType(o, EnvDTE.BuildEvents)
+            o = Nothing
         End If
 
-        objects = m_pSite.GetEventSourceInstance("EnvironmentEvents", "SelectionEvents")
-        If Not objects Is Nothing Then
-            EnvironmentEvents.SelectionEvents = CType(objects, EnvDTE.SelectionEvents)
-            objects = Nothing
+        o = m_pSite.GetEventSourceInstance("EnvironmentEvents", "SelectionEvents")
+        If Not o Is Nothing Then
+            EnvironmentEvents.SelectionEvents = CType(o, EnvDTE.SelectionEvents)
+            o = Nothing
         End If
 
-        objects = m_pSite.GetEventSourceInstance("EnvironmentEvents", "OutputWindowEvents")
-        If Not objects Is Nothing Then
-            EnvironmentEvents.OutputWindowEvents = CType(objects, EnvDTE.OutputWindowEvents)
-            objects = Nothing
+        o = m_pSite.GetEventSourceInstance("EnvironmentEvents", "OutputWindowEvents")
+        If Not o Is Nothing Then
+            EnvironmentEvents.OutputWindowEvents = CType(o, EnvDTE.OutputWindowEvents)
+            o = Nothing
         End If
 
-        objects = m_pSite.GetEventSourceInstance("EnvironmentEvents", "FindEvents")
-        If Not objects Is Nothing Then
-            EnvironmentEvents.FindEvents = CType(objects, EnvDTE.FindEvents)
-            objects = Nothing
+        o = m_pSite.GetEventSourceInstance("EnvironmentEvents", "FindEvents")
+        If Not o Is Nothing Then
+            EnvironmentEvents.FindEvents = CType(o, EnvDTE.FindEvents)
+            o = Nothing
         End If
 
-        objects = m_pSite.GetEventSourceInstance("EnvironmentEvents", "TaskListEvents")
-        If Not objects Is Nothing Then
-            EnvironmentEvents.TaskListEvents = CType(objects, EnvDTE.TaskListEvents)
-            objects = Nothing
+        o = m_pSite.GetEventSourceInstance("EnvironmentEvents", "TaskListEvents")
+        If Not o Is Nothing Then
+            EnvironmentEvents.TaskListEvents = CType(o, EnvDTE.TaskListEvents)
+            o = Nothing
         End If
 
-        objects = m_pSite.GetEventSourceInstance("EnvironmentEvents", "WindowEvents")
-        If Not objects Is Nothing Then
-            EnvironmentEvents.WindowEvents = CType(objects, EnvDTE.WindowEvents)
-            objects = Nothing
+        o = m_pSite.GetEventSourceInstance("EnvironmentEvents", "WindowEvents")
+        If Not o Is Nothing Then
+            EnvironmentEvents.WindowEvents = CType(o, EnvDTE.WindowEvents)
+            o = Nothing
         End If
 
-        objects = m_pSite.GetEventSourceInstance("EnvironmentEvents", "DocumentEvents")
-        If Not objects Is Nothing Then
-            EnvironmentEvents.DocumentEvents = CType(objects, EnvDTE.DocumentEvents)
-            objects = Nothing
+        o = m_pSite.GetEventSourceInstance("EnvironmentEvents", "DocumentEvents")
+        If Not o Is Nothing Then
+            EnvironmentEvents.DocumentEvents = CType(o, EnvDTE.DocumentEvents)
+            o = Nothing
         End If
 
-        objects = m_pSite.GetEventSourceInstance("EnvironmentEvents", "DTEEvents")
-        If Not objects Is Nothing Then
-            EnvironmentEvents.DTEEvents = CType(objects, EnvDTE.DTEEvents)
-            objects = Nothing
+        o = m_pSite.GetEventSourceInstance("EnvironmentEvents", "DTEEvents")
+        If Not o Is Nothing Then
+            EnvironmentEvents.DTEEvents = CType(o, EnvDTE.DTEEvents)
+            o = Nothing
         End If
 
         ' DTE is fetched last. The cast throws InvalidCastException if the site returns something
