@@ -47,7 +47,7 @@ Public Class _Startup
 	''' </summary>
 	Public Sub PushVBHostIntoLibrary()
 		m_VBHost = New Microsoft.VisualBasic.CompilerServices.HostServices
-		Microsoft.VisualBasic.CompilerServices.HostServices.VBHost = CType(Me, Microsoft.VisualBasic.CompilerServices.IVbHost)
+		Microsoft.VisualBasic.CompilerServices.HostServices.VBHost = Me
 	End Sub
 
 	Public Function GetParentWindow() As System.Windows.Forms.IWin32Window Implements Microsoft.VisualBasic.CompilerServices.IVbHost.GetParentWindow
