@@ -185,7 +185,6 @@ Public Module VirtualFunctionFinder
     '****************************************************************'
 
     Sub CheckFunction(ByVal oCodeFunction As CodeFunction)
-        Dim lFCN As Boolean = True
         Dim vcCodeFunction As VCCodeFunction
         Try
 
@@ -193,11 +192,11 @@ Public Module VirtualFunctionFinder
             ' checked through CanOverride instead.
             If TypeOf oCodeFunction Is VCCodeFunction Then
                 vcCodeFunction = oCodeFunction
-                If (vcCodeFunction.IsVirtual = lFCN) Then
+                If vcCodeFunction.IsVirtual Then
                     AddToTaskList(vcCodeFunction)
                 End If
             Else
-                If (oCodeFunction.CanOverride = lFCN) Then
+                If oCodeFunction.CanOverride Then
                     AddToTaskList(oCodeFunction)
                 End If
             End If
