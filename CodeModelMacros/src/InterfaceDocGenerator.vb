@@ -31,10 +31,9 @@ Public Module InterfaceDocGenerator
         Dim oCodeINTF As Microsoft.VisualStudio.VCCodeModel.VCCodeInterface
         Dim oCodeCLS As Microsoft.VisualStudio.VCCodeModel.VCCodeClass
         Dim oCodeMethod As Microsoft.VisualStudio.VCCodeModel.VCCodeFunction
-        Dim strClass As String
+        Dim strMethodName As String
         Dim oTempMethod As Microsoft.VisualStudio.VCCodeModel.VCCodeFunction
-        Dim oTempCLS As Microsoft.VisualStudio.VCCodeModel.VCCodeInterface
-        Dim strTempClass As String
+        Dim oTempINTF As Microsoft.VisualStudio.VCCodeModel.VCCodeInterface
 
         Try
             If DTE.Solution Is Nothing Then
@@ -60,11 +59,10 @@ Public Module InterfaceDocGenerator
 
                         For Each oCodeCLS In oCodeModel.Classes()
 
-                            strTempClass = oCodeINTF.Name
                             ' Find returns Nothing when this class does not implement the
                             ' interface.
-                            oTempCLS = oCodeCLS.ImplementedInterfaces.Find(strTempClass)
-                            If Not (oTempCLS Is Nothing) Then
+                            oTempINTF = oCodeCLS.ImplementedInterfaces.Find(oCodeINTF.Name)
+                            If Not (oTempINTF Is Nothing) Then
                                 ' Process all methods in the interface.
                                 For Each oCodeMethod In oCodeINTF.Functions()
 
@@ -72,19 +70,19 @@ Public Module InterfaceDocGenerator
                                     ' interface, but appear in the class as put_, get_ or putref_
                                     ' functions. The name is prefixed to match, so a propget
                                     ' method Color is looked up as get_Color.
-                                    strClass = oCodeMethod.Name
+                                    strMethodName = oCodeMethod.Name
 
                                     ' Check to see if the method is not a property.
                                     If oCodeMethod.Attributes.Find("propput") IsNot Nothing Then _
-                                        strClass = "put_" & strClass
+                                        strMethodName = "put_" & strMethodName
                                     If oCodeMethod.Attributes.Find("propget") IsNot Nothing Then _
-                                        strClass = "get_" & strClass
+                                        strMethodName = "get_" & strMethodName
                                     If oCodeMethod.Attributes.Find("propputref") IsNot Nothing Then _
-                                        strClass = "putref_" & strClass
+                                        strMethodName = "putref_" & strMethodName
 
                                     ' Interface methods with no matching function in the class are
                                     ' left out of the table.
-                                    oTempMethod = oCodeCLS.Functions.Find(strClass)
+                                    oTempMethod = oCodeCLS.Functions.Find(strMethodName)
 
                                     If Not (oTempMethod Is Nothing) Then
 
