@@ -42,11 +42,9 @@ Public Module UserTypeGenerator
             oSW = System.IO.File.CreateText("c:\usertype.dat")
 
             ' Get all the classes in the solution.
-            Dim oCF As VCCodeClass
-            Dim nClassCount As Integer = 0
-            For Each oCF In oCM.Classes
-                oSW.WriteLine(oCF.Name)
-                nClassCount = nClassCount + 1
+            Dim oCodeClass As VCCodeClass
+            For Each oCodeClass In oCM.Classes
+                oSW.WriteLine(oCodeClass.Name)
             Next
 
             'Close the file.
